@@ -220,6 +220,7 @@ Public Class gp2x
 
   Private Sub start()
     annulation = False
+    fini = False
     bplay.Enabled = False
     bpause.Enabled = False
     bstop.Enabled = False

@@ -15,6 +15,18 @@ Friend Module Program
     Return form
   End Function
 
+  ' Runs a job on the started window with its dialogs answered, then closes the window.
+  Sub Run(ByVal job As Action(Of gp2x, Dialogs))
+    Dim form As gp2x = Start()
+    Try
+      Using dialogs As New Dialogs(form)
+        job(form, dialogs)
+      End Using
+    Finally
+      form.Close()
+    End Try
+  End Sub
+
   ' A user's move on a control that has no public way in: TrackBar.OnScroll, TextBox.OnDragDrop, ...
   Sub Raise(ByVal control As Control, ByVal name As String, ByVal e As EventArgs)
     control.GetType().GetMethod(name, Hidden).Invoke(control, {e})
