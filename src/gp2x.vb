@@ -118,7 +118,7 @@ Public Class gp2x
       adressevideo.Text = GetDossier(files(0), True)
 
     End If
-    QTMovie.URL = adressevideo.Text
+    QTMovie.URL = e.Data.GetData(DataFormats.FileDrop)(0)
     dataIsQT = 1
     chargerQuicktime()
   End Sub
