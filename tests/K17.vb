@@ -121,14 +121,16 @@ Friend Class K17
   End Function
 
   ' The first place where a frame differs from its picture, in 16-bit colour; Nothing where none does.
-  Public Function Mismatch(ByVal frame As Integer, ByVal picture As String) As String
-    Using bmp As New Bitmap(picture)
-      For y As Integer = 0 To Height - 1
-        For x As Integer = 0 To Width - 1
-          If Pixel(frame, x, y) <> Colour16(bmp.GetPixel(x, y)) Then Return "frame " & frame & " at " & x & "," & y
+  Public Function Mismatch(ByVal pictures() As String) As String
+    For frame As Integer = 0 To pictures.Length - 1
+      Using bmp As New Bitmap(pictures(frame))
+        For y As Integer = 0 To Height - 1
+          For x As Integer = 0 To Width - 1
+            If Pixel(frame, x, y) <> Colour16(bmp.GetPixel(x, y)) Then Return "frame " & frame & " at " & x & "," & y
+          Next
         Next
-      Next
-    End Using
+      End Using
+    Next
     Return Nothing
   End Function
 

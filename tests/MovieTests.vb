@@ -27,9 +27,7 @@ Public Class MovieTests
           Dim k17 As New K17(movie.Replace(".mov", ".k17"))
           Assert.True(k17.WholeFileRead)
           Assert.Equal({320, 240, 3}, {k17.Width, k17.Height, k17.Frames})
-          For f As Integer = 0 To 2
-            Assert.Null(k17.Mismatch(f, Made.Value(f + 1)))
-          Next
+          Assert.Null(k17.Mismatch(Made.Value.Skip(1).ToArray()))
         End Sub)
   End Sub
 

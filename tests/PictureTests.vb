@@ -55,9 +55,7 @@ Public Class PictureTests
           Assert.True(k17.WholeFileRead)
           Assert.Equal({17, 0, 64, 48, 0, 3}, {k17.Version, k17.Quality, k17.Width, k17.Height, k17.Alpha, k17.Frames})
           Assert.Equal(form.txtnbtiles.Text, CStr(k17.TileCount))
-          For f As Integer = 0 To 2
-            Assert.Null(k17.Mismatch(f, files(f)))
-          Next
+          Assert.Null(k17.Mismatch(files))
         End Sub)
   End Sub
 
@@ -87,9 +85,7 @@ Public Class PictureTests
 
           Dim k17 As K17 = Compress(form, dialogs, files, 0, False)
           Assert.Equal(3, k17.Frames)
-          For f As Integer = 0 To 2
-            Assert.Null(k17.Mismatch(f, files(f)))
-          Next
+          Assert.Null(k17.Mismatch(files))
         End Sub)
   End Sub
 
@@ -108,7 +104,7 @@ Public Class PictureTests
             Assert.Equal(1, k17.Map(p, 0))
             Assert.Equal(p Mod 6, k17.Mirrors(p, 0))
           Next
-          Assert.Null(k17.Mismatch(0, file))
+          Assert.Null(k17.Mismatch({file}))
         End Sub)
   End Sub
 
