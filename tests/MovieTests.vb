@@ -7,9 +7,9 @@ Public Class MovieTests
       Dim frames() As String = Enumerable.Range(1, 3).Select(Function(f) Picture(Path.Combine(folder, "frame" & f & ".png"), 320, 240,
         Function(x, y) Color.FromArgb(((x + 8 * f) Mod 32) * 8, (y Mod 32) * 8, If(x < 160, 200, 40)))).ToArray()
       Dim movie As String = Path.Combine(folder, "movie.mov")
-      Dim ffmpeg As New Diagnostics.ProcessStartInfo("ffmpeg", "-v error -framerate 25 -i """ & Path.Combine(folder, "frame%d.png") & """ -c:v qtrle -pix_fmt rgb24 """ & movie & """")
+      Dim ffmpeg As New ProcessStartInfo("ffmpeg", "-v error -framerate 25 -i """ & Path.Combine(folder, "frame%d.png") & """ -c:v qtrle -pix_fmt rgb24 """ & movie & """")
       ffmpeg.UseShellExecute = False
-      Diagnostics.Process.Start(ffmpeg).WaitForExit()
+      Process.Start(ffmpeg).WaitForExit()
       Return {movie}.Concat(frames).ToArray()
     End Function)
 
