@@ -41,7 +41,7 @@ Module Module1
 		Else
 			'cherche l'extension dans le nom et la vire
 			lInd = InStrRev(sTmp, ".") - 1
-			If (lInd <= 0) Then
+			If (lInd <= InStrRev(sTmp, "\")) Then
 				'rien à virer
 			Else
 				sTmp = Left(sTmp, lInd)
@@ -55,7 +55,7 @@ Module Module1
 		Dim lInd As Long
 		sTmp = LongFileName
 		lInd = InStrRev(sTmp, ".") - 1
-		If (lInd <= 0) Then
+		If (lInd <= InStrRev(sTmp, "\")) Then
 			'rien à virer
 		Else
 			sTmp = Left(sTmp, lInd)
@@ -66,8 +66,8 @@ Module Module1
 	Public Function GetFileExtention(ByVal sFileName As String, ByVal WithDot As Boolean) As String
 		Dim lInd As Long
 		lInd = InStrRev(sFileName, ".")
-		' Without a dot and WithDot False, the whole name comes back.
-		GetFileExtention = Mid(sFileName, lInd + IIf(WithDot, 0, 1))
+		' Without a dot, the whole name comes back.
+		GetFileExtention = Mid(sFileName, Math.Max(lInd + IIf(WithDot, 0, 1), 1))
 	End Function
 
 	Public Function GetFileFolder(ByVal LongFileName As String, ByVal PathSeparator As Boolean) As String
@@ -76,8 +76,8 @@ Module Module1
 		Dim lInd2 As Long
 		lInd2 = InStrRev(LongFileName, "\") - 1
 		' For "C:\a\b\f.txt" the last "\" is at 7, the one before at 5, so the result is "b".
-		lInd1 = InStrRev(LongFileName, "\", lInd2) + 1
-		GetFileFolder = Mid(LongFileName, lInd1, lInd2 - lInd1 + 1) & IIf(PathSeparator, "\", "")
+		lInd1 = InStrRev(LongFileName, "\", Math.Max(lInd2, 1)) + 1
+		GetFileFolder = Mid(LongFileName, lInd1, Math.Max(lInd2 - lInd1 + 1, 0)) & IIf(PathSeparator, "\", "")
 	End Function
 
 	Public Function conv_dec_bin(ByVal dec As Long) As String

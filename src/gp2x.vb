@@ -19,8 +19,8 @@ Public Class gp2x
   Dim extra As Integer
 
   Dim images(MAX_FRAMES) As String
-  Dim map_bin(1200000) As UInt16
-  Dim mapMirroirs(1200000) As Byte
+  Dim map_bin(105 * 60 * MAX_FRAMES) As UInt16
+  Dim mapMirroirs(105 * 60 * MAX_FRAMES) As Byte
 
   Dim onetile(64) As System.Drawing.Color
   Dim oneTileCopies(64) As Byte
@@ -145,9 +145,9 @@ Public Class gp2x
 
       If OpenFileDialog1.FileNames Is Nothing = False Then
 
-        For w = 0 To OpenFileDialog1.FileNames.Length - 1
+        For w = 0 To Math.Min(OpenFileDialog1.FileNames.Length, MAX_FRAMES) - 1
           images(w) = OpenFileDialog1.FileNames(w)
-          nbframes = nbframes + 1
+          nbframes = w + 1
         Next w
         dataIsQT = 0
       Else
@@ -241,6 +241,9 @@ Public Class gp2x
 
  Private Sub compression_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles compression.Click
 
+    If dimx > 840 Or dimy > 480 Then
+      MsgBox("invalid size: larger than 840x480") : Exit Sub
+    End If
     start()
     amorcer_tilesRLE()
 
@@ -380,7 +383,7 @@ Public Class gp2x
             Exit For
           End If
         Next
-        If position = 255 Then
+        If position = 255 And totalTiles <= MAX_TILES Then
           For x = 0 To 64 - 1
             tilesR(totalTiles, x) = onetileAR(x)
             tilesV(totalTiles, x) = onetileAV(x)
@@ -622,7 +625,7 @@ Public Class gp2x
             diffB = Math.Abs(tilesB16(t, i3) - tilesB16(t, i2))
             If diffR + diffV + diffB > toleranceRLE Then Exit For
           Next nbCopies
-          topCoul(oneTilePix16(index)) = topCoul(oneTilePix16(index)) + 1
+          topCoul(oneTilePix16(i2)) = topCoul(oneTilePix16(i2)) + 1
           index = index + nbCopies
         Loop
       End If
@@ -807,7 +810,7 @@ Public Class gp2x
     Dim tmp1(MAX_FRAMES) As Short
     Dim tmp2(MAX_FRAMES) As Byte
     c = 0 : r = 0
-    t = map_bin(i)
+    t = map_bin(map)
     For fr As Byte = 1 To nbframes - 1
       If t = map_bin(map + (fr * nbtilesxy)) Then
         r = r + 1
@@ -931,7 +934,7 @@ Public Class gp2x
           tailleMap += 1
         Next
         If (repetitionsMap + 1) Mod 2 = 1 Then
-          If pass = 0 Then tailleMap += 1 'on rajoute un octet pour que ça tombe juste.
+          ecriture(0, 1, pass) : If pass = 0 Then tailleMap += 1 'on rajoute un octet pour que ça tombe juste.
         End If
       End If
 
@@ -1241,7 +1244,7 @@ Public Class gp2x
     nbtilesxy = nbtilesx * nbtilesy
     frameRate = QTMovie.Movie.StaticFrameRate
     TextBoxFrameRate.Text = frameRate
-    nbframes = QTMovie.Movie.Duration / 24
+    nbframes = Math.Min(QTMovie.Movie.Duration / 24, MAX_FRAMES)
     nbimages.Text = nbframes
 
     QTMovie.Visible = True

@@ -3,6 +3,7 @@ Friend Class K17
 
   Public Version, Quality, Alpha As Integer
   Public Width, Height, Frames, TileCount, Positions As Integer
+  Public MapWords, MapBytes As Integer
   Public ReadOnly Palette(255) As Integer
   Public Map(,), Mirrors(,) As Integer
   Public ReadOnly Tiles As New List(Of Integer())
@@ -15,15 +16,17 @@ Friend Class K17
       Width = r.ReadUInt16() : Height = r.ReadUInt16()
       Alpha = r.ReadByte() : r.ReadByte()
       Frames = r.ReadUInt16() : TileCount = r.ReadUInt16()
-      r.ReadInt32() : r.ReadInt32()
+      r.ReadInt32() : MapWords = r.ReadInt32()
       For i As Integer = 0 To 255
         Palette(i) = r.ReadUInt16()
       Next
       Positions = (Width \ 8) * (Height \ 8)
       ReDim Map(Positions - 1, Frames - 1), Mirrors(Positions - 1, Frames - 1)
+      Dim mapStart As Long = r.BaseStream.Position
       For p As Integer = 0 To Positions - 1
         Dim runs As Integer = r.ReadUInt16()
         Dim repeats() As Byte = If(runs = 0, Enumerable.Repeat(CByte(0), Frames).ToArray(), r.ReadBytes(runs))
+        If runs Mod 2 = 1 Then r.ReadByte() ' the byte that keeps the tile numbers on 16-bit words
         Dim f As Integer = 0
         For Each extra As Byte In repeats
           Dim t As Integer = r.ReadUInt16()
@@ -32,6 +35,7 @@ Friend Class K17
           Next
         Next
       Next
+      MapBytes = r.BaseStream.Position - mapStart
       For k As Integer = 0 To (Positions * Frames - 1) \ 5
         Dim codes As Integer = r.ReadUInt16()
         For j As Integer = 0 To 4

@@ -1,10 +1,10 @@
 Public Class PictureTests
 
-  ' Three 64x48 pictures, each with repeated tiles and tiles of its own.
+  ' Three 64x48 pictures, each with repeated tiles and tiles of its own; the left half is the same in all three.
   Private Shared Function Pictures() As String()
     Dim folder As String = TempFolder()
     Return Enumerable.Range(1, 3).Select(Function(f) Picture(Path.Combine(folder, "pic" & f & ".png"), 64, 48,
-      Function(x, y) Color.FromArgb((x Mod 16) * 16, (y * 5 + f * 20) Mod 256, If(x < 32, 40, x * f)))).ToArray()
+      Function(x, y) Color.FromArgb((x Mod 16) * 16, (y * 5 + If(x < 32, 0, f * 20)) Mod 256, If(x < 32, 40, x * f)))).ToArray()
   End Function
 
   ' Loads the pictures with the compression settings given, compresses them and reads the file written.
@@ -53,6 +53,7 @@ Public Class PictureTests
           Assert.Equal("OK", form.operation.Text)
           Dim k17 As New K17(first & ".k17")
           Assert.True(k17.WholeFileRead)
+          Assert.Equal(2 * k17.MapWords, k17.MapBytes)
           Assert.Equal({17, 0, 64, 48, 0, 3}, {k17.Version, k17.Quality, k17.Width, k17.Height, k17.Alpha, k17.Frames})
           Assert.Equal(form.txtnbtiles.Text, CStr(k17.TileCount))
           Assert.Null(k17.Mismatch(files))
@@ -60,12 +61,42 @@ Public Class PictureTests
   End Sub
 
   <Fact>
-  Public Sub APictureNotAMultipleOf8GivesItsMessages()
-    Dim file As String = Picture(Path.Combine(TempFolder(), "odd.png"), 65, 47, Function(x, y) Color.Gray)
+  Public Sub APictureOfAnInvalidSizeGivesItsMessages()
+    Dim folder As String = TempFolder()
+    Dim odd As String = Picture(Path.Combine(folder, "odd.png"), 65, 47, Function(x, y) Color.Gray)
+    Dim large As String = Picture(Path.Combine(folder, "large.png"), 848, 480, Function(x, y) Color.Gray)
     Run(Sub(form, dialogs)
-          dialogs.Files = {file}
+          dialogs.Files = {odd}
           form.charger.PerformClick()
           Assert.Equal({"invalid width: not a multiple of 8", "invalid height: not a multiple of 8"}, dialogs.Messages)
+          dialogs.Messages.Clear()
+          dialogs.Files = {large}
+          form.charger.PerformClick()
+          form.compression.PerformClick()
+          Assert.Equal({"invalid size: larger than 840x480"}, dialogs.Messages)
+          Assert.False(File.Exists(Path.Combine(folder, "large.k17")))
+        End Sub)
+  End Sub
+
+  <Fact>
+  Public Sub ASecondLoadCountsOnlyItsOwnPicturesAndALoadKeepsAtMost250()
+    ' Named .bmp, out of the dialog's first filter, so that Mono's dialog makes no thumbnails of them.
+    Dim folder As String = TempFolder()
+    Dim many() As String = Enumerable.Range(1, 252).Select(Function(f) Picture(Path.Combine(folder, "many" & f & ".bmp"), 8, 8, Function(x, y) Color.Gray)).ToArray()
+    Dim files() As String = Pictures()
+    Run(Sub(form, dialogs)
+          form.OpenFileDialog1.InitialDirectory = folder
+          dialogs.Files = many.Select(AddressOf Path.GetFileName).ToArray()
+          form.charger.PerformClick()
+          Assert.Equal("250", form.nbimages.Text)
+          dialogs.Files = files
+          form.charger.PerformClick()
+          Assert.Equal("3", form.nbimages.Text)
+          form.tol.Value = 0
+          form.compression.PerformClick()
+          Dim k17 As New K17(form.adressevideo.Text & ".k17")
+          Assert.Equal(3, k17.Frames)
+          Assert.Null(k17.Mismatch(files))
         End Sub)
   End Sub
 
