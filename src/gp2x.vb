@@ -249,7 +249,7 @@ Public Class gp2x
 
     If dataIsQT = 0 Then
       fcourante = 0
-      Do While fcourante <= 250
+      Do While fcourante <= MAX_FRAMES
         imag.Image = System.Drawing.Bitmap.FromFile(images(fcourante))
         nomimage.Text = GetFileName(images(fcourante), True)
         operation.Text = "compressing frame " & (fcourante + 1)
@@ -265,7 +265,7 @@ Public Class gp2x
       QTMovie.Movie.Rewind()
       QTMovie.Visible = False
       fcourante = 0
-      Do While fcourante <= 250
+      Do While fcourante <= MAX_FRAMES
         QTMovie.Movie.CopyFrame(QTMovie.Movie.Time)
         imag.Image = Clipboard.GetImage
         nomimage.Text = GetFileName(images(fcourante), True)
