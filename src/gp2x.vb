@@ -102,11 +102,11 @@ Public Class gp2x
   Dim tailleTiles As Integer
 
 
-  Private Sub adresevideo_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles adressevideo.DragEnter
+  Private Sub adressevideo_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles adressevideo.DragEnter
     If e.Data.GetDataPresent(DataFormats.FileDrop) Then e.Effect = DragDropEffects.All
   End Sub
 
-  Private Sub dragBox_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles adressevideo.DragDrop
+  Private Sub adressevideo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles adressevideo.DragDrop
 
     If e.Data.GetDataPresent(DataFormats.FileDrop) Then
       Dim files() As String
