@@ -138,7 +138,6 @@ Public Class gp2x
     OpenFileDialog1.Filter = "Fichiers *.png|*.png|Fichiers *.bmp|*.bmp|Fichiers *.jpg|*.jpg|Fichiers *.gif|*.gif|Tous les fichiers|*.*"
     OpenFileDialog1.Multiselect = True
 
-    Dim message As String
     Dim w, h As Integer
 
     If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -172,13 +171,11 @@ Public Class gp2x
     nbtilesy = imag.Height / 8
 
     If nbtilesx * 8 <> dimx Then
-      message = "invalid width: not a multiple of 8"
-      MsgBox(message)
+      MsgBox("invalid width: not a multiple of 8")
     End If
 
     If nbtilesy * 8 <> dimy Then
-      message = "invalid height: not a multiple of 8"
-      MsgBox(message)
+      MsgBox("invalid height: not a multiple of 8")
     End If
     Me.Width = 330 + imag.Width + 10 + 8
     nbtilesxy = nbtilesx * nbtilesy
