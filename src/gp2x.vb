@@ -1225,7 +1225,7 @@ Public Class gp2x
   Private Sub chargerQuicktime()
 
     '**** load quicktime movie **** 
-    System.Console.WriteLine("Age: {0}", QTMovie.URL)
+    System.Console.WriteLine("URL: {0}", QTMovie.URL)
     If QTMovie.Movie.Width < 320 Then
       QTMovie.Movie.Width = 320
     End If
